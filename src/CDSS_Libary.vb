@@ -265,6 +265,7 @@ Public Class CDSS_Libary
 
                 Return "OK"
             Catch ex As Exception
+                destFile.Close()
                 Return "1" & ex.Message
             End Try
         End Get
@@ -286,6 +287,7 @@ Public Class CDSS_Libary
 
                 Return tblHash
             Catch ex As Exception
+                If Not srcFile Is Nothing Then srcFile.Close()
                 tblHash("ERROR") = ex.Message
 
                 Return tblHash

@@ -51,4 +51,24 @@ Public Class CDSSTests
         Assert.Equal("Type not allowed: System.Version", cLib.LOADHASHFILE(vFile)("ERROR"))
     End Sub
 
+    'A failed load or save leaves the file free for the next save
+    <Fact>
+    Public Sub FailedLoadOrSaveFreesTheFile()
+        Dim cLib As New CDSS_Libary()
+        Dim sFile As String = Path.GetTempFileName()
+        Dim tbl As New Hashtable()
+        tbl("version") = New Version(1, 2)
+        Assert.Equal("OK", cLib.SAVEHASHFILE(sFile, tbl))
+        Assert.True(cLib.LOADHASHFILE(sFile).ContainsKey("ERROR"))
+        tbl.Remove("version")
+        tbl("name") = "Ann"
+        Assert.Equal("OK", cLib.SAVEHASHFILE(sFile, tbl))
+
+        tbl("item") = New CDSS_Libary()
+        Assert.StartsWith("1", cLib.SAVEHASHFILE(sFile, tbl))
+        tbl.Remove("item")
+        Assert.Equal("OK", cLib.SAVEHASHFILE(sFile, tbl))
+        Assert.Equal("Ann", cLib.LOADHASHFILE(sFile)("name"))
+    End Sub
+
 End Class
