@@ -1,6 +1,6 @@
 Public Class CDSSTests
 
-    'J1 and J4: the window starts and its combo box lists name-and-data items
+    'The window starts and its combo box lists name-and-data items
     <Fact>
     Public Sub MainWindowListsNamedItems()
         Using f As New frmMain()
@@ -14,7 +14,7 @@ Public Class CDSSTests
         End Using
     End Sub
 
-    'J2 and J3: DES-CBC with the library's key and IV, and back
+    'DES-CBC with the library's key and IV, and back
     <Fact>
     Public Sub EncryptAndDecrypt()
         Dim cLib As New CDSS_Libary()
@@ -25,7 +25,7 @@ Public Class CDSSTests
         Assert.Equal("1" & ex.Message, cLib.DECRYPT("not base64!"))
     End Sub
 
-    'J5 and J6: a table saves and loads back; a missing file or a refused type loads as "ERROR"
+    'A table saves and loads back; a missing file or a refused type loads as "ERROR"
     <Fact>
     Public Sub SaveAndLoadTable()
         Dim cLib As New CDSS_Libary()
