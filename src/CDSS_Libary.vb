@@ -189,8 +189,7 @@ Public Class CDSS_Libary
             ms.Flush()
             Return Convert.ToBase64String(ms.GetBuffer, 0, CInt(ms.Length))
         Catch ex As Exception
-            Dim val As String = "1" & ex.Message
-            Return val
+            Return "1" & ex.Message
         End Try
     End Function
 
@@ -208,8 +207,7 @@ Public Class CDSS_Libary
             Dim sr As StreamReader = New StreamReader(dec_64)
             Return sr.ReadToEnd()
         Catch ex As Exception
-            Dim val As String = "1" & ex.Message
-            Return val
+            Return "1" & ex.Message
         End Try
     End Function
 #End Region
