@@ -6,7 +6,7 @@ Imports System.Security.Cryptography
 
 Public Class CDSS_Libary
 
-#Region "Mahagement Fields"
+#Region "Management Fields"
     Private KEY_64(7) As Byte
     Private IV_64(7) As Byte
 
